@@ -17,7 +17,6 @@ Partial Public Class Form1
 
     Dim gev1() As String
     Dim gev2() As String
-    Dim gen() As Google.Apis.Calendar.v3.Data.Event
     Dim gcf1 As Boolean
     Dim authf As OAuth2Authenticator(Of NativeApplicationClient)
 

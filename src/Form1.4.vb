@@ -5,7 +5,7 @@ Imports System.Globalization
 Imports System.Xml
 
 Imports Outlook = Microsoft.Office.Interop.Outlook
-Imports IWshRuntimeLibrary = IWshRuntimeLibrary
+Imports IWshRuntimeLibrary
 Imports Google.Apis
 Imports Google.Apis.Authentication.OAuth2
 Imports Google.Apis.Authentication.OAuth2.DotNetOpenAuth
@@ -663,6 +663,7 @@ Partial Public Class Form1
         Dim sr3 As StreamWriter = New StreamWriter(Application.UserAppDataPath + "\\LastSyncTime")
         sr3.WriteLine(Now.ToString)
         sr3.Close()
+        If CheckBox9.Checked Then ShowSyncNotice()
         Timer2.Start()
     End Sub
 

@@ -15,7 +15,7 @@ Partial Public Class Form1
     Dim etry As Google.Apis.Calendar.v3.Data.CalendarListEntry
     Dim cnt_delo, cnt_delg As Integer
     Dim serv1 As Google.Apis.Calendar.v3.CalendarService
-    Dim Application As Object
+    Dim OutlookApplication As Object
     Dim ns As Outlook.NameSpace
     Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
 
@@ -436,7 +436,7 @@ Partial Public Class Form1
         ' cached for later calls.
         If tzs Is Nothing Then
             Try
-                tzs = Application.TimeZones
+                tzs = OutlookApplication.TimeZones
             Catch ex As NullReferenceException
                 WriteEventErrorLog("Cant init outlook..." & ex.Message)
             End Try

@@ -23,7 +23,6 @@ Partial Public Class Form1
     ''' Set to 1 just before the sync stops on a time zone with no Windows mapping.
     ''' </summary>
     Dim except As Integer
-    Dim gen() As [Event]
     ''' <summary>
     ''' Outlook indices already matched to a Google event, stored as strings, so a second Google
     ''' event with the same key goes to a different appointment.

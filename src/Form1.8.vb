@@ -6,7 +6,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private ofid As String()
-    Private gen As Google.Apis.Calendar.v3.Data.Event()
     Private app1 As Object
     Private mf As Outlook.MAPIFolder
 

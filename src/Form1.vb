@@ -106,8 +106,8 @@ Partial Public Class Form1
                 If app1 Is Nothing Then
                     app1 = New Microsoft.Office.Interop.Outlook.ApplicationClass()
                 End If
-                If Application Is Nothing Then
-                    Application = New Microsoft.Office.Interop.Outlook.ApplicationClass()
+                If OutlookApplication Is Nothing Then
+                    OutlookApplication = New Microsoft.Office.Interop.Outlook.ApplicationClass()
                 End If
             Catch ex As SystemException
                 WriteEventErrorLog("Cant init outlook..." & ex.Message)
@@ -120,19 +120,19 @@ Partial Public Class Form1
             Try
                 ' This throws NullReferenceException when Outlook could not be created, and tzs
                 ' keeps its earlier value. Other exceptions fall through to the outer Catch.
-                tzs = Application.TimeZones
+                tzs = OutlookApplication.TimeZones
             Catch ex As NullReferenceException
                 WriteEventErrorLog("Cant init outlook..." & ex.Message)
             End Try
             My.Forms.GmailAuth.WebBrowser1.DocumentText = "Signing into Google... please wait"
             LoadProxyInfo()
-            LoadGmailInfo()
             Try
                 ' A failed schedule load is only logged, so Outlook is still initialised.
                 LoadSchedinfo()
             Catch ex As SystemException
                 WriteEventErrorLog("Cant Load Scheduled info..." & ex.Message)
             End Try
+            LoadGmailInfo()
             InitializeOutlook()
             flgdelw = 0
         Catch ex As SystemException

@@ -1,0 +1,3 @@
+Public Class GmailAuth
+
+End Class
