@@ -301,12 +301,13 @@ Namespace Global.Google.Apis.Calendar.v3
         End Function
 
         Private Shared Function Load(ByVal file As String) As CalendarStore
-            Dim doc = XDocument.Load(file)
-            Dim root = doc.Root
+            Dim doc As New Xml.XmlDocument()
+            doc.Load(file)
+            Dim root = doc.DocumentElement
             Dim cal As New CalendarStore() With {.file = file, .Entry = New CalendarListEntry() With {
-                .Id = CStr(root.Attribute("Id")), .Summary = CStr(root.Attribute("Summary")), .TimeZone = CStr(root.Attribute("TimeZone"))}}
-            For Each el In root.Elements("Event")
-                Dim ev = CType(Serializer.Deserialize(el.CreateReader()), [Event])
+                .Id = root.GetAttribute("Id"), .Summary = root.GetAttribute("Summary"), .TimeZone = root.GetAttribute("TimeZone")}}
+            For Each el As Xml.XmlElement In root.SelectNodes("Event")
+                Dim ev = CType(Serializer.Deserialize(New Xml.XmlNodeReader(el)), [Event])
                 If ev.Updated Is Nothing Then ev.Updated = IO.File.GetLastWriteTimeUtc(file).ToString("yyyy-MM-dd'T'HH:mm:ss.fff'Z'")
                 cal.Events.Add(ev)
             Next
@@ -314,15 +315,17 @@ Namespace Global.Google.Apis.Calendar.v3
         End Function
 
         Friend Sub Save()
-            Dim root As New XElement("Calendar", New XAttribute("Id", Entry.Id), New XAttribute("Summary", If(Entry.Summary, "")), New XAttribute("TimeZone", If(Entry.TimeZone, "UTC")))
+            Dim doc As New Xml.XmlDocument()
+            Dim root = doc.AppendChild(doc.CreateElement("Calendar"))
+            root.Attributes.Append(doc.CreateAttribute("Id")).Value = Entry.Id
+            root.Attributes.Append(doc.CreateAttribute("Summary")).Value = Entry.Summary
+            root.Attributes.Append(doc.CreateAttribute("TimeZone")).Value = Entry.TimeZone
             For Each ev In Events
-                Dim doc As New XDocument()
-                Using w = doc.CreateWriter()
+                Using w = root.CreateNavigator().AppendChild()
                     Serializer.Serialize(w, ev, New XmlSerializerNamespaces({New Xml.XmlQualifiedName("", "")}))
                 End Using
-                root.Add(doc.Root)
             Next
-            root.Save(file)
+            doc.Save(file)
         End Sub
 
         Friend Function IndexOf(ByVal eventId As String) As Integer

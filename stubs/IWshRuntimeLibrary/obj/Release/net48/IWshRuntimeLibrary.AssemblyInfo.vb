@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("IWshRuntimeLibrary"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Release"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+b905f63f8609cb3042cef34d662c8e129b9aa6d7"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+4aebebffb04cb6b31b07475ec313ede493c5f89c"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("IWshRuntimeLibrary"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("IWshRuntimeLibrary"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0")> 
