@@ -546,7 +546,7 @@ Partial Public Class Form1
             Try
                 ' Releases the COM item on each pass so Outlook items are not held until garbage
                 ' collection. The Exit For paths above skip this step.
-                Runtime.InteropServices.Marshal.ReleaseComObject(ev)
+                If ev IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(ev) Then Runtime.InteropServices.Marshal.ReleaseComObject(ev)
             Catch ex As Runtime.InteropServices.COMException
             Catch ex As NullReferenceException
                 WriteEventErrorLog("Cant Sync EventN " & ex.Message)

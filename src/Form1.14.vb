@@ -866,7 +866,7 @@ Partial Public Class Form1
                 End If
                 ' The COM reference is released on each pass so Outlook isn't left holding one
                 ' open item per Outlook appointment.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(e)
+                If e IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(e) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(e)
                 e = Nothing
             Catch ex As System.Runtime.InteropServices.COMException
                 ' Only COM failures are caught at this level; the loop then moves on to the next

@@ -71,7 +71,7 @@ Partial Public Class Form1
                 ToolStripStatusLabel1.Text = "Checking for Deletion " & i.ToString & "/" & (OuCalcnt - 1).ToString
                 Me.Refresh2()
                 ' loops through Outlook to see which were deleted from Google Cal...
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(apptItem)
+                If apptItem IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(apptItem) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(apptItem)
                 apptItem = Nothing
             Catch ex As System.SystemException
                 ' Code to handle any exception that may occur.

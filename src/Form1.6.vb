@@ -343,7 +343,7 @@ Partial Public Class Form1
                     End If
                     ' The COM item is released on every pass, so Outlook does not keep one open
                     ' item per event.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oitem)
+                    If oitem IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(oitem) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oitem)
                     oitem = Nothing
                 Else
                     ' With no unclaimed match, a new appointment is created.

@@ -307,7 +307,7 @@ Namespace Global.Google.Apis.Calendar.v3
             Dim cal As New CalendarStore() With {.file = file, .Entry = New CalendarListEntry() With {
                 .Id = root.GetAttribute("Id"), .Summary = root.GetAttribute("Summary"), .TimeZone = root.GetAttribute("TimeZone")}}
             For Each el As Xml.XmlElement In root.SelectNodes("Event")
-                Dim ev = CType(Serializer.Deserialize(New Xml.XmlNodeReader(el)), [Event])
+                Dim ev = Normalize(CType(Serializer.Deserialize(New Xml.XmlNodeReader(el)), [Event]))
                 If ev.Updated Is Nothing Then ev.Updated = IO.File.GetLastWriteTimeUtc(file).ToString("yyyy-MM-dd'T'HH:mm:ss.fff'Z'")
                 cal.Events.Add(ev)
             Next
@@ -321,9 +321,11 @@ Namespace Global.Google.Apis.Calendar.v3
             root.Attributes.Append(doc.CreateAttribute("Summary")).Value = Entry.Summary
             root.Attributes.Append(doc.CreateAttribute("TimeZone")).Value = Entry.TimeZone
             For Each ev In Events
-                Using w = root.CreateNavigator().AppendChild()
-                    Serializer.Serialize(w, ev, New XmlSerializerNamespaces({New Xml.XmlQualifiedName("", "")}))
-                End Using
+                Dim text As New StringWriter()
+                Serializer.Serialize(text, ev, New XmlSerializerNamespaces({New Xml.XmlQualifiedName("", "")}))
+                Dim one As New Xml.XmlDocument()
+                one.LoadXml(text.ToString())
+                root.AppendChild(doc.ImportNode(one.DocumentElement, True))
             Next
             doc.Save(file)
         End Sub
@@ -342,8 +344,16 @@ Namespace Global.Google.Apis.Calendar.v3
             Using s As New MemoryStream()
                 Serializer.Serialize(s, ev)
                 s.Position = 0
-                Return CType(Serializer.Deserialize(s), [Event])
+                Return Normalize(CType(Serializer.Deserialize(s), [Event]))
             End Using
+        End Function
+
+        ' A list that the XML leaves empty is no list, as the service answers.
+        Private Shared Function Normalize(ByVal ev As [Event]) As [Event]
+            If ev.Recurrence IsNot Nothing AndAlso ev.Recurrence.Count = 0 Then ev.Recurrence = Nothing
+            If ev.Attendees IsNot Nothing AndAlso ev.Attendees.Count = 0 Then ev.Attendees = Nothing
+            If ev.Reminders IsNot Nothing AndAlso ev.Reminders.Overrides IsNot Nothing AndAlso ev.Reminders.Overrides.Count = 0 Then ev.Reminders.Overrides = Nothing
+            Return ev
         End Function
 
         ' An all-day date starts at midnight in the calendar's zone; a time without an offset is

@@ -334,7 +334,7 @@ Namespace Global.Microsoft.Office.Interop.Outlook
         ' As in Outlook, asking for the pattern makes the item recurring: weekly on its start day.
         Public Function GetRecurrencePattern() As RecurrencePattern
             If Pattern Is Nothing Then
-                Pattern = New RecurrencePattern() With {.DayOfWeekMask = CType(1 << Start.DayOfWeek, OlDaysOfWeek)}
+                Pattern = New RecurrencePattern()
             End If
             Pattern.Item = Me
             Return Pattern
@@ -456,7 +456,18 @@ Namespace Global.Microsoft.Office.Interop.Outlook
 
         Public Property RecurrenceType As OlRecurrenceType = OlRecurrenceType.olRecursWeekly
         Public Property Interval As Integer = 1
+        Private mask As OlDaysOfWeek
+
+        ' A weekly pattern with no days recurs on its start day.
         Public Property DayOfWeekMask As OlDaysOfWeek
+            Get
+                If mask = 0 AndAlso RecurrenceType = OlRecurrenceType.olRecursWeekly AndAlso Item IsNot Nothing Then Return CType(1 << Item.Start.DayOfWeek, OlDaysOfWeek)
+                Return mask
+            End Get
+            Set(ByVal value As OlDaysOfWeek)
+                mask = value
+            End Set
+        End Property
         Public Property DayOfMonth As Integer
         Public Property MonthOfYear As Integer
         Public Property Instance As Integer
@@ -538,8 +549,8 @@ Namespace Global.Microsoft.Office.Interop.Outlook
         End Function
 
         Private Function OnWeekday(ByVal d As Date, ByVal first As Date) As Boolean
-            Dim mask As Integer = If(DayOfWeekMask = 0, 1 << first.DayOfWeek, CInt(DayOfWeekMask))
-            Return (mask And (1 << d.DayOfWeek)) <> 0
+            Dim days As Integer = If(DayOfWeekMask = 0, 1 << first.DayOfWeek, CInt(DayOfWeekMask))
+            Return (days And (1 << d.DayOfWeek)) <> 0
         End Function
 
         ' Day d is the Instance-th day of its month that the mask allows (Instance 5: the last one).
