@@ -348,8 +348,10 @@ Namespace Global.Google.Apis.Calendar.v3
             End Using
         End Function
 
-        ' A list that the XML leaves empty is no list, as the service answers.
+        ' A list that the XML leaves empty is no list, and an event without reminders has the
+        ' calendar's default ones, as the service answers.
         Private Shared Function Normalize(ByVal ev As [Event]) As [Event]
+            If ev.Reminders Is Nothing Then ev.Reminders = New [Event].RemindersData() With {.UseDefault = True}
             If ev.Recurrence IsNot Nothing AndAlso ev.Recurrence.Count = 0 Then ev.Recurrence = Nothing
             If ev.Attendees IsNot Nothing AndAlso ev.Attendees.Count = 0 Then ev.Attendees = Nothing
             If ev.Reminders IsNot Nothing AndAlso ev.Reminders.Overrides IsNot Nothing AndAlso ev.Reminders.Overrides.Count = 0 Then ev.Reminders.Overrides = Nothing

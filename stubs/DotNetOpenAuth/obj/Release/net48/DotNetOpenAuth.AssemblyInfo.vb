@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("DotNetOpenAuth"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Release"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+1c364d3fa8d22d54a9f1a65a2f8ea908d921982b"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+ab7cdd1f8409724b616f0aad04618d1d7bf8814f"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("DotNetOpenAuth"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("DotNetOpenAuth"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0")> 
