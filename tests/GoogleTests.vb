@@ -43,18 +43,7 @@ Public Class GoogleTests
     Public Sub ForgettingTheTokensMakesTheNextRequestSignInAgain()
         Start()
         Form.clearTokenSettings()
-        Dim pageShown As Boolean = False
-        Dim person As New Timer() With {.Interval = 300}
-        AddHandler person.Tick, Sub()
-                                    If WindowsApplication1.My.MyProject.Forms.GmailAuth.Visible Then
-                                        pageShown = True
-                                        WindowsApplication1.My.MyProject.Forms.GmailAuth.Close()
-                                    End If
-                                End Sub
-        person.Start()
-        Form.GetAllGmailEvents()
-        person.Stop()
-        Assert.That(pageShown, [Is].True)
+        Assert.That(ClosingTheSignInPage(AddressOf Form.GetAllGmailEvents), [Is].True)
         Assert.That(Field("gcf1"), [Is].False)
         Assert.That(WindowsApplication1.My.MySettings.Default.RefreshToken, [Is].Not.Empty.And.Not.EqualTo("kept"))
     End Sub

@@ -74,6 +74,22 @@ Public MustInherit Class ProgramTest
         Return shown
     End Function
 
+    ' Closes the Google sign-in page as a person would; returns whether it was shown.
+    Protected Shared Function ClosingTheSignInPage(ByVal action As Action) As Boolean
+        Dim shown As Boolean = False
+        Dim person As New Timer() With {.Interval = 300}
+        AddHandler person.Tick, Sub()
+                                    If WindowsApplication1.My.MyProject.Forms.GmailAuth.Visible Then
+                                        shown = True
+                                        WindowsApplication1.My.MyProject.Forms.GmailAuth.Close()
+                                    End If
+                                End Sub
+        person.Start()
+        action()
+        person.Stop()
+        Return shown
+    End Function
+
     ' The Outlook stand-in's calendar folder, as a person sees it in Outlook.
     Protected Shared Function OutlookCalendar() As Outlook.MAPIFolder
         Return New Outlook.Application().GetNamespace("MAPI").GetFolderFromID("Personal Folders/Calendar")
