@@ -634,6 +634,7 @@ Partial Class Form1
         'Label42
         '
         Me.Label42.Name = "Label42"
+        Me.Label42.Visible = False
         Me.Label42.Location = New System.Drawing.Point(12, 140)
         Me.Label42.Size = New System.Drawing.Size(100, 20)
         Me.Label42.Text = "Next sync at :"
@@ -642,6 +643,7 @@ Partial Class Form1
         'Label44
         '
         Me.Label44.Name = "Label44"
+        Me.Label44.Visible = False
         Me.Label44.Location = New System.Drawing.Point(115, 140)
         Me.Label44.Size = New System.Drawing.Size(200, 20)
         Me.GroupBox17.Controls.Add(Me.Label44)
@@ -729,6 +731,7 @@ Partial Class Form1
         'TextBox10
         '
         Me.TextBox10.Name = "TextBox10"
+        Me.TextBox10.ReadOnly = True
         Me.TextBox10.Location = New System.Drawing.Point(105, 47)
         Me.TextBox10.Size = New System.Drawing.Size(315, 20)
         Me.GroupBox20.Controls.Add(Me.TextBox10)
@@ -744,6 +747,7 @@ Partial Class Form1
         'TextBox11
         '
         Me.TextBox11.Name = "TextBox11"
+        Me.TextBox11.ReadOnly = True
         Me.TextBox11.Location = New System.Drawing.Point(105, 73)
         Me.TextBox11.Size = New System.Drawing.Size(315, 20)
         Me.GroupBox20.Controls.Add(Me.TextBox11)
