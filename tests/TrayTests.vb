@@ -4,7 +4,7 @@ Public Class TrayTests
     Inherits ProgramTest
 
     <TestCase(0, "", False)>
-    <TestCase(1, "http://127.0.0.1:3128", True)>
+    <TestCase(1, "http://localhost:3128", True)>
     <TestCase(2, "", False)>
     Public Sub TheProxyChoiceIsWrittenAndReadBack(ByVal kind As Integer, ByVal address As String, ByVal credentials As Boolean)
         Start()
