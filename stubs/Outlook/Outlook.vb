@@ -87,11 +87,7 @@ Namespace Global.Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property TimeZones As TimeZones
             Get
-                Dim list As New TimeZones()
-                For i = 0 To Zones.GetLength(0) - 1
-                    list.Add(New TimeZone(Zones(i, 0), TimeZoneInfo.FindSystemTimeZoneById(Zones(i, 1))))
-                Next
-                Return list
+                Return TimeZone.All
             End Get
         End Property
     End Class
@@ -110,17 +106,28 @@ Namespace Global.Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property ID As String
 
+        ' The zones are read once; every item and Application shares them.
+        Friend Shared ReadOnly All As TimeZones = ReadZones()
+        Friend Shared ReadOnly LocalID As String = FindLocalID()
+
+        Private Shared Function ReadZones() As TimeZones
+            Dim list As New TimeZones()
+            For i = 0 To Zones.GetLength(0) - 1
+                list.Add(New TimeZone(Zones(i, 0), TimeZoneInfo.FindSystemTimeZoneById(Zones(i, 1))))
+            Next
+            Return list
+        End Function
+
         Friend Shared Function Find(ByVal id As String) As TimeZone
-            Dim zone = New Application().TimeZones.FirstOrDefault(Function(z) z.ID = id)
+            Dim zone = All.FirstOrDefault(Function(z) z.ID = id)
             If zone Is Nothing Then Throw New COMException("Unknown time zone : " & id)
             Return zone
         End Function
 
         ' The Windows id of the machine's zone: the entry with the same IANA id, else the same rules.
-        Friend Shared Function LocalID() As String
-            Dim all = New Application().TimeZones
-            Dim zone = If(all.FirstOrDefault(Function(z) z.Info.Id = TimeZoneInfo.Local.Id),
-                          all.FirstOrDefault(Function(z) z.Info.HasSameRules(TimeZoneInfo.Local)))
+        Private Shared Function FindLocalID() As String
+            Dim zone = If(All.FirstOrDefault(Function(z) z.Info.Id = TimeZoneInfo.Local.Id),
+                          All.FirstOrDefault(Function(z) z.Info.HasSameRules(TimeZoneInfo.Local)))
             Return If(zone Is Nothing, "UTC", zone.ID)
         End Function
     End Class
@@ -269,8 +276,8 @@ Namespace Global.Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        <XmlElement("StartTimeZone")> Public Property StartZoneID As String = TimeZone.LocalID()
-        <XmlElement("EndTimeZone")> Public Property EndZoneID As String = TimeZone.LocalID()
+        <XmlElement("StartTimeZone")> Public Property StartZoneID As String = TimeZone.LocalID
+        <XmlElement("EndTimeZone")> Public Property EndZoneID As String = TimeZone.LocalID
         Public Property AllDayEvent As Boolean
         Public Property Location As String
         Public Property Body As String
