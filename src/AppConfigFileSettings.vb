@@ -14,18 +14,16 @@ Public Class AppConfigFileSettings
                                   ByVal KeyValue As String, ByVal keytype As String)
         Dim xmlDoc As New System.Xml.XmlDocument()
         xmlDoc.Load(System.AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
-        Dim xmlElem As XmlElement
+        Dim xmlElem As XmlNode
         Dim xmlNode1, xmlNode2 As XmlNode
         Dim xmlAttr1, xmlAttr2, xmlAttr3, xmlAttr4, xmlAttr5, xmlAttr6 As XmlAttribute
 
         For Each xmlElem In xmlDoc.DocumentElement
             If xmlElem.Name = "system.net" Then
 
-                ' Assumes system.net's first child node holds the proxy element as its own first
-                ' child. ChildNodes counts XML comments too, so a comment placed there shifts
-                ' both.
-                xmlNode1 = xmlElem.ChildNodes(0).ChildNodes(0)
-                xmlNode2 = xmlElem.ChildNodes(0)
+                ' The elements are taken by name, so XML comments beside them are passed over.
+                xmlNode1 = xmlElem("defaultProxy")("proxy")
+                xmlNode2 = xmlElem("defaultProxy")
 
                 If keytype = "1" Then
                     ' Clearing first keeps attributes from the previous mode from surviving the

@@ -269,9 +269,9 @@ Partial Public Class Form1
            "Africa/Maputo", _
            "Africa/Maseru", _
            "Africa/Mbabane", _
-           "Africa/Tripoli", _
-           "Asia/Amman", _
            "Asia/Beirut", _
+           "Asia/Amman", _
+           "Africa/Tripoli", _
            "Europe/Minsk", _
            "Asia/Gaza", _
            "Asia/Jerusalem", _
@@ -337,8 +337,8 @@ Partial Public Class Form1
            "Asia/Colombo", _
            "Asia/Calcutta", _
            "Asia/Katmandu", _
-           "Antarctica/Mawson", _
            "Asia/Almaty", _
+           "Antarctica/Mawson", _
            "Asia/Bishkek", _
            "Asia/Dhaka", _
            "Asia/Qyzylorda", _
@@ -387,8 +387,8 @@ Partial Public Class Form1
            "Asia/Tokyo", _
            "Pacific/Palau", _
            "Australia/Adelaide", _
-           "Australia/Broken_Hill", _
            "Australia/Darwin", _
+           "Australia/Broken_Hill", _
            "Antarctica/DumontDUrville", _
            "Asia/Yakutsk", _
            "Australia/Brisbane", _
@@ -412,11 +412,11 @@ Partial Public Class Form1
            "Pacific/Norfolk", _
            "Antarctica/McMurdo", _
            "Antarctica/South_Pole", _
-           "Asia/Anadyr", _
+           "Pacific/Fiji", _
            "Asia/Kamchatka", _
            "Asia/Magadan", _
            "Pacific/Auckland", _
-           "Pacific/Fiji", _
+           "Asia/Anadyr", _
            "Pacific/Funafuti", _
            "Pacific/Kwajalein", _
            "Pacific/Majuro", _
@@ -424,15 +424,15 @@ Partial Public Class Form1
            "Pacific/Tarawa", _
            "Pacific/Wake", _
            "Pacific/Wallis", _
-           "Pacific/Chatham", _
-           "Pacific/Enderbury", _
            "Pacific/Tongatapu", _
+           "Pacific/Enderbury", _
+           "Pacific/Chatham", _
            "Pacific/Kiritimati", _
            "Europe/Belgrade", _
            "Etc/GMT+12", _
            "America/Chihuahua", _
            "America/Mexico_City", _
-           "America/Edmonton", _
+           "America/Regina", _
            "Etc/GMT", _
            "Asia/Kamchatka", _
            "Asia/Baku", _

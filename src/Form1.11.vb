@@ -81,9 +81,15 @@ Partial Public Class Form1
             Label8.Text = "Outlook Calendar : " & calFolder.Name & " in " & calFolder.Parent.name & vbCr & "Outlook Appointments : " & calFolder.Items.Count.ToString
             WriteEventErrorLog("Calendar name : " & calFolder.Name & " in " & calFolder.Parent.name)
         Catch ex As NullReferenceException
-
+            Me.except = 1
+            ToolStripStatusLabel1.Text = "Error in Fetching Outlook Calendar"
+            WriteEventErrorLog("Outlook Calendar Error.." & "NrE" & "Error Detail :" & ex.Message)
+            Exit Sub
         Catch ex As SystemException
-
+            Me.except = 1
+            ToolStripStatusLabel1.Text = "Unable to connect. Restart Outlook & Calendar Sync and try"
+            WriteEventErrorLog("Outlook Connect Error.." & "SYSE" & "Error Detail :" & ex.Message)
+            Exit Sub
         End Try
         Dim start As Date = DateTime.Now
         ' Truncated to midnight so the whole of today falls inside the window.
@@ -164,7 +170,7 @@ Partial Public Class Form1
 
                 Try
                     If aci.IsRecurring Then
-                        If aci.GetRecurrencePattern.PatternEndDate < start1 And aci.GetRecurrencePattern.PatternStartDate > DateAdd(DateInterval.Day, 30, start1) Then
+                        If aci.GetRecurrencePattern.PatternEndDate < start1 Or aci.GetRecurrencePattern.PatternStartDate > DateAdd(DateInterval.Day, 30, start1) Then
                             Continue For
                         End If
                         If CheckRecurrenceinInterval(aci, start1, DateAdd(DateInterval.Day, 30, start1)) = False Then
@@ -186,6 +192,8 @@ Partial Public Class Form1
                 Dim op As String = mfitems(i).GetType().InvokeMember("MessageClass", Reflection.BindingFlags.GetProperty, Nothing, mfitems(i), Nothing).ToString
 
                 WriteEventErrorLog("The object is not an appointment...It is a " & op)
+
+                Continue For
 
             Catch ex As Runtime.InteropServices.COMException
 
@@ -211,8 +219,8 @@ Partial Public Class Form1
                 oev1(a) = aci.Start.ToString
                 oev2(a) = aci.Subject
                 If aci.UserProperties.Count > 0 Then
-                    If aci.UserProperties.Item(1).Name = "Lid" Then
-                        oev(a) = aci.UserProperties.Item(1).Value.ToString
+                    If aci.UserProperties.Find("Lid") IsNot Nothing Then
+                        oev(a) = aci.UserProperties.Find("Lid").Value.ToString
                     End If
                     Trace.WriteLine(aci.Subject)
                     Trace.WriteLine(aci.UserProperties.Item(1).Name & "=" & aci.UserProperties.Item(1).Value.ToString)

@@ -49,7 +49,7 @@ Partial Public Class Form1
                     ' resumes one past the skipped index, and any other hit is taken.
                     If Exev = -1 Or eventdp1 Is Nothing Then
                         Exit Do
-                    ElseIf Array.IndexOf(eventdp1, Exev) <> -1 Then
+                    ElseIf Array.IndexOf(eventdp1, Exev, 0, idxev) <> -1 Then
                         ' Resuming at Exev + 1 lets the same id appear more than once in gev, with
                         ' each copy used by at most one Outlook item per run. Each pass moves os
                         ' forward, so the loop ends once IndexOf runs off the end and returns -1.
@@ -81,7 +81,6 @@ Partial Public Class Form1
                         Else
                             gen(Exev).Transparency = "transparent"
                         End If
-                        gen(Exev).ICalUID = "affds" & Exev.ToString
 
                         ' Old rules are dropped first so that the Add calls below leave exactly
                         ' one rule instead of adding to what Google returned.
@@ -116,12 +115,10 @@ Partial Public Class Form1
                             ' event's start zone map to different Windows zones. When they match,
                             ' the time goes out bare and st.TimeZone places it.
                             If st.TimeZone IsNot Nothing AndAlso IanatoWindows(etry.TimeZone, ev.Subject) <> IanatoWindows(st.TimeZone, ev.Subject) Then
-                                ' "K" alone would be read as a standard format string and fail, so
-                                ' the space makes it a custom pattern and Trim removes the space
-                                ' again. The offset comes from this machine at the moment of the
-                                ' sync, not at the event date. On a machine at UTC+02:00, the text
-                                ' gets "+02:00" appended.
-                                st.DateTime = CusDateFormat1(ev.Start) & Trim(Now.ToString("K "))
+                                ' The offset is this machine's offset at the event date, not at
+                                ' the moment of the sync. For a summer date on a machine at
+                                ' UTC+01:00 standard time, the text gets "+02:00" appended.
+                                st.DateTime = CusDateFormat1(ev.Start) & New DateTimeOffset(ev.Start).ToString("zzz")
                             End If
 
                             gen(Exev).Start = st
@@ -135,7 +132,7 @@ Partial Public Class Form1
 
 
                             If et.TimeZone IsNot Nothing AndAlso IanatoWindows(etry.TimeZone, ev.Subject) <> IanatoWindows(et.TimeZone, ev.Subject) Then
-                                et.DateTime = CusDateFormat1(ev.End) & Trim(Now.ToString("K "))
+                                et.DateTime = CusDateFormat1(ev.End) & New DateTimeOffset(ev.End).ToString("zzz")
                             End If
 
 
@@ -204,10 +201,10 @@ Partial Public Class Form1
                                     ' series replace it with the UTC date-time built below.
                                     If ev.AllDayEvent = False Then
                                         en_u = ev.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
-                                        ' The offset uses time of day only. An end at 18:00 local
-                                        ' with EndUTC at 16:00 gives -2 hours, so the pattern end
-                                        ' date at 18:00 becomes 16:00 UTC.
-                                        utc_ofs = New TimeSpan(ev.EndUTC.Hour, ev.EndUTC.Minute, ev.EndUTC.Second) - New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
+                                        ' The offset is the whole gap between EndUTC and End. An
+                                        ' end at 18:00 local with EndUTC at 16:00 gives -2 hours, so
+                                        ' the pattern end date at 18:00 becomes 16:00 UTC.
+                                        utc_ofs = ev.EndUTC - ev.End
                                         ' T and Z are not .NET date format specifiers, so they
                                         ' appear as literal text and give a UTC stamp ending in
                                         ' "T160000Z" for the example below.
@@ -278,7 +275,7 @@ Partial Public Class Form1
                                     enu = enu & ev.GetRecurrencePattern.PatternEndDate.Day.ToString
                                     If ev.AllDayEvent = False Then
                                         en_u = ev.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
-                                        utc_ofs = New TimeSpan(ev.EndUTC.Hour, ev.EndUTC.Minute, ev.EndUTC.Second) - New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
+                                        utc_ofs = ev.EndUTC - ev.End
                                         enu = (en_u + utc_ofs).ToString("yyyyMMddTHHmmssZ")
                                     End If
                                 End If
@@ -343,7 +340,7 @@ Partial Public Class Form1
                                     enu = enu & ev.GetRecurrencePattern.PatternEndDate.Day.ToString
                                     If ev.AllDayEvent = False Then
                                         en_u = ev.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
-                                        utc_ofs = New TimeSpan(ev.EndUTC.Hour, ev.EndUTC.Minute, ev.EndUTC.Second) - New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
+                                        utc_ofs = ev.EndUTC - ev.End
                                         enu = (en_u + utc_ofs).ToString("yyyyMMddTHHmmssZ")
                                     End If
                                 End If
@@ -389,7 +386,7 @@ Partial Public Class Form1
                                         ' For any other day set, the instance number is written in
                                         ' front of the day code. Instance 2 gives "BYDAY=2"
                                         ' followed by the code from getoutlookdAysmask.
-                                        std = std & "BYDAY=" & ev.GetRecurrencePattern.Instance.ToString & getoutlookdAysmask(ev.GetRecurrencePattern.DayOfWeekMask)
+                                        std = std & "BYDAY=" & If(ev.GetRecurrencePattern.Instance = 5, "-1", ev.GetRecurrencePattern.Instance.ToString) & getoutlookdAysmask(ev.GetRecurrencePattern.DayOfWeekMask)
                                     End If
                                 End If
 
@@ -445,7 +442,7 @@ Partial Public Class Form1
                                     enu = enu & ev.GetRecurrencePattern.PatternEndDate.Day.ToString
                                     If ev.AllDayEvent = False Then
                                         en_u = ev.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
-                                        utc_ofs = New TimeSpan(ev.EndUTC.Hour, ev.EndUTC.Minute, ev.EndUTC.Second) - New TimeSpan(ev.End.Hour, ev.End.Minute, ev.End.Second)
+                                        utc_ofs = ev.EndUTC - ev.End
                                         enu = (en_u + utc_ofs).ToString("yyyyMMddTHHmmssZ")
                                     End If
                                 End If
@@ -498,10 +495,10 @@ Partial Public Class Form1
                             serv1.Events.Update(gen(Exev), etry.Id, gen(Exev).Id).Fetch()
                             cnte_ok += 1
                             ' Counting down from Count keeps the remaining indices valid as each
-                            ' Remove shifts the later ones. Every user property on the item is
-                            ' deleted, not only the one written below.
+                            ' Remove shifts the later ones. Only an earlier "Lid" is deleted;
+                            ' other user properties stay.
                             For i As Integer = ev.UserProperties.Count To 1 Step -1
-                                ev.UserProperties.Remove(i)
+                                If ev.UserProperties(i).Name = "Lid" Then ev.UserProperties.Remove(i)
                             Next
                             Try
                                 Dim up1 As Microsoft.Office.Interop.Outlook.UserProperty

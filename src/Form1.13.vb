@@ -270,9 +270,8 @@ Partial Public Class Form1
 
         Dim calendarList As Google.Apis.Calendar.v3.Data.CalendarList = calplist.Fetch()
 
-        ' Always uses the fourth calendar in the list as returned; fewer than four calendars
-        ' throws here.
-        etry = calendarList.Items(3)
+        ' Uses the calendar chosen in ComboBox3, which lists the calendars in the same order.
+        etry = calendarList.Items(Math.Max(ComboBox3.SelectedIndex, 0))
 
     End Sub
     Public Sub GetAllGmlEvents()
@@ -284,7 +283,7 @@ Partial Public Class Form1
 
         Dim calendarList As Google.Apis.Calendar.v3.Data.CalendarList = calplist.Fetch()
 
-        etry = calendarList.Items(3)
+        etry = calendarList.Items(Math.Max(ComboBox3.SelectedIndex, 0))
         MsgBox("Etry ID" & etry.Id)
         Dim elr As EventsResource.ListRequest = serv1.Events.List(etry.Id)
         elr.MaxResults = 10000
@@ -304,15 +303,15 @@ Partial Public Class Form1
                 My.Forms.GmailAuth.WebBrowser1.DocumentText = int
 
                 ' For each id containing "_", instances are expanded between its start and end
-                ' dates and the first one is written back unchanged; an empty result throws at
-                ' Items(0).
+                ' (the date, or the date-time of a timed event) and the first one is written back
+                ' unchanged; an empty result throws at Items(0).
                 If eventItem.Id.Contains("_") Then
                     If eventItem.Start IsNot Nothing Then
                         Dim elrnew As EventsResource.ListRequest = serv1.Events.List(etry.Id)
                         elrnew.SingleEvents = True
                         elrnew.MaxResults = 10000
-                        elrnew.TimeMin = Convert.ToDateTime(eventItem.Start.Date).ToString("yyyy-MM-dd'T'HH:mm:ss.fffZ")
-                        elrnew.TimeMax = Convert.ToDateTime(eventItem.End.Date).ToString("yyyy-MM-dd'T'HH:mm:ss.fffZ")
+                        elrnew.TimeMin = Convert.ToDateTime(If(eventItem.Start.Date, eventItem.Start.DateTime)).ToString("yyyy-MM-dd'T'HH:mm:ss.fffZ")
+                        elrnew.TimeMax = Convert.ToDateTime(If(eventItem.End.Date, eventItem.End.DateTime)).ToString("yyyy-MM-dd'T'HH:mm:ss.fffZ")
 
                         Dim Neventss As Google.Apis.Calendar.v3.Data.Events = elrnew.Fetch()
 

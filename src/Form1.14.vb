@@ -52,7 +52,7 @@ Partial Public Class Form1
                     ' A Google index already written to eventdp1 was paired with an earlier
                     ' Outlook item in this pass, so the search moves on instead of syncing the
                     ' same event twice.
-                    If Array.IndexOf(eventdp1, ieg) <> -1 Then
+                    If Array.IndexOf(eventdp1, ieg, 0, a) <> -1 Then
                         ieg1 = ieg + 1
                         ieg = -1
                     Else
@@ -95,7 +95,6 @@ Partial Public Class Form1
                             Else
                                 gen(ieg).Transparency = "transparent"
                             End If
-                            gen(ieg).ICalUID = "affds" + ieg.ToString
                             ' Any earlier rule is dropped first; it is rebuilt below only when the
                             ' Outlook item recurs, so a non-recurring Outlook item turns the
                             ' Google event into a single one.
@@ -123,10 +122,9 @@ Partial Public Class Form1
                                     ' Only when the event zone differs from the calendar zone
                                     ' (etry) is an offset added.
                                     If IanatoWindows(etry.TimeZone, e.Subject) <> IanatoWindows(sdt.TimeZone, e.Subject) Then
-                                        ' Format "K " yields the local offset of the machine clock
-                                        ' now, e.g. "+02:00 "; Trim drops the trailing space taken
-                                        ' from the format string.
-                                        sdt.DateTime = CusDateFormat1(e.Start) + Trim(Now().ToString("K "))
+                                        ' The offset is the machine's offset at the event's own
+                                        ' date, e.g. "+02:00" for a summer date.
+                                        sdt.DateTime = CusDateFormat1(e.Start) + New DateTimeOffset(e.Start).ToString("zzz")
                                     End If
                                 End If
                                 ' With no IANA name for the Outlook zone, the pass stops here and
@@ -142,7 +140,7 @@ Partial Public Class Form1
                                 sdt1.TimeZone = WindowstoIana(e.EndTimeZone.ID, e.Subject)
                                 If sdt1.TimeZone IsNot Nothing Then
                                     If IanatoWindows(etry.TimeZone, e.Subject) <> IanatoWindows(sdt1.TimeZone, e.Subject) Then
-                                        sdt1.DateTime = CusDateFormat1(e.End) + Trim(Now().ToString("K "))
+                                        sdt1.DateTime = CusDateFormat1(e.End) + New DateTimeOffset(e.End).ToString("zzz")
                                     End If
                                 End If
                                 ' Same rule for the end zone: no mapping ends the whole pass.
@@ -229,7 +227,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = tsp2 - tsp1
+                                            tsp3 = e.EndUTC - e.End
 
                                             sumdate = sumdate1 + tsp3
                                             ' T and Z are not .NET format specifiers, so they
@@ -311,7 +309,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = tsp2 - tsp1
+                                            tsp3 = e.EndUTC - e.End
                                             sumdate = sumdate1 + tsp3
                                             newdate = sumdate.ToString("yyyyMMddTHHmmssZ")
                                         End If
@@ -390,7 +388,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = tsp2 - tsp1
+                                            tsp3 = e.EndUTC - e.End
                                             sumdate = sumdate1 + tsp3
                                             newdate = sumdate.ToString("yyyyMMddTHHmmssZ")
                                         End If
@@ -432,7 +430,7 @@ Partial Public Class Form1
                                         Else
                                             ' Any other mask prefixes the instance number to the
                                             ' day list, giving an RRULE ordinal weekday.
-                                            rstart = rstart & "BYDAY=" & e.GetRecurrencePattern.Instance.ToString & getoutlookdAysmask(e.GetRecurrencePattern.DayOfWeekMask)
+                                            rstart = rstart & "BYDAY=" & If(e.GetRecurrencePattern.Instance = 5, "-1", e.GetRecurrencePattern.Instance.ToString) & getoutlookdAysmask(e.GetRecurrencePattern.DayOfWeekMask)
                                         End If
 
                                     End If
@@ -502,7 +500,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = tsp2 - tsp1
+                                            tsp3 = e.EndUTC - e.End
                                             sumdate = sumdate1 + tsp3
                                             newdate = sumdate.ToString("yyyyMMddTHHmmssZ")
                                         End If
@@ -559,16 +557,15 @@ Partial Public Class Form1
                                 cnte_ok = cnte_ok + 1
                                 Dim up_id As Integer = e.UserProperties.Count
                                 ' UserProperties is 1-based and removal shifts later entries, so
-                                ' it is emptied from the last index down.
+                                ' an earlier "Lid" is removed from the last index down.
                                 While up_id >= 1
-                                    e.UserProperties.Remove(up_id)
+                                    If e.UserProperties(up_id).Name = "Lid" Then e.UserProperties.Remove(up_id)
                                     up_id = up_id - 1
                                 End While
                                 Try
                                     Dim us3 As Microsoft.Office.Interop.Outlook.UserProperty
-                                    ' After a successful update the Outlook item keeps only one
-                                    ' user property, "Lid", holding the Google event id, and is
-                                    ' saved.
+                                    ' After a successful update the Outlook item keeps one "Lid"
+                                    ' property, holding the Google event id, and is saved.
                                     us3 = e.UserProperties.Add("Lid", Microsoft.Office.Interop.Outlook.OlUserPropertyType.olText, False, 1)
                                     us3.Value = gen(ieg).Id
                                     e.Save()
@@ -861,6 +858,7 @@ Partial Public Class Form1
                             InsertGEntry(e) ' one dir
                         End If
                     Catch ex As System.SystemException
+                        WriteEventErrorLog("Cant Sync Event " + ex.Message)
                     End Try
 
                 End If

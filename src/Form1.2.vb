@@ -81,7 +81,7 @@ Partial Public Class Form1
     End Function
     Function CheckRecurrenceinInterval(ByVal itn As AppointmentItem, ByVal d1 As Date, ByVal d2 As Date) As Boolean
 
-        Dim mdate As DateTime = d1
+        Dim mdate As DateTime = d1.Date
         Dim cmdate As DateTime = mdate
 
         If (Not itn.AllDayEvent) Then

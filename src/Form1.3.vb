@@ -102,10 +102,9 @@ Partial Public Class Form1
 
                     If gstart.TimeZone IsNot Nothing Then
                         If IanatoWindows(etry.TimeZone, oeb.Subject) <> IanatoWindows(gstart.TimeZone, oeb.Subject) Then
-                            ' Now.ToString("K") alone would be taken as a one-letter standard
-                            ' format string and throw, so "K " forces the custom offset specifier.
-                            ' Trim then drops the space, leaving the local offset such as +05:30.
-                            gstart.DateTime = CusDateFormat1(oeb.Start) + Trim(Now.ToString("K "))
+                            ' The local offset at the appointment's own date, such as +05:30,
+                            ' as the code that writes the event appends it.
+                            gstart.DateTime = CusDateFormat1(oeb.Start) + New DateTimeOffset(oeb.Start).ToString("zzz")
                         End If
                     End If
                     ' CDate parses with the current culture, so whatever CusDateFormat1 returns
@@ -128,8 +127,8 @@ Partial Public Class Form1
                     gend.TimeZone = WindowstoIana(oeb.EndTimeZone.ID, oeb.Subject)
                     gend.DateTime = CusDateFormat1(oeb.End)
                     If gend.TimeZone IsNot Nothing Then
-                        If IanatoWindows(etry.TimeZone, oeb.Subject) <> IanatoWindows(gstart.TimeZone, oeb.Subject) Then
-                            gend.DateTime = CusDateFormat1(oeb.End) + Trim(Now.ToString("K "))
+                        If IanatoWindows(etry.TimeZone, oeb.Subject) <> IanatoWindows(gend.TimeZone, oeb.Subject) Then
+                            gend.DateTime = CusDateFormat1(oeb.End) + New DateTimeOffset(oeb.End).ToString("zzz")
                         End If
                     End If
 
@@ -243,7 +242,7 @@ Partial Public Class Form1
                                 ' so UNTIL is the end day at 150000. The Z in the format string is
                                 ' copied literally.
                                 Dim p = oeb.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
-                                Dim q = New TimeSpan(oeb.EndUTC.Hour, oeb.EndUTC.Minute, oeb.EndUTC.Second) - New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
+                                Dim q = oeb.EndUTC - oeb.End
                                 Dim r = p + q
                                 eed = r.ToString("yyyyMMddTHHmmssZ")
                             End If
@@ -258,12 +257,13 @@ Partial Public Class Form1
                         ''Start and end date of event did not support while creating rule. so doing it manually
 
                         r1 = r1 + "RRULE:FREQ=DAILY"
-                        ' UNTIL is added only for patterns that have an end date.
+                        r1 = r1 + ";INTERVAL=" + oeb.GetRecurrencePattern.Interval.ToString
+                        ' UNTIL is added only for patterns that have an end date, after INTERVAL as
+                        ' the rule is written.
                         If Not oeb.GetRecurrencePattern.NoEndDate Then
                             r1 = r1 + ";UNTIL=" + eed + ""
                         End If
 
-                        r1 = r1 + ";INTERVAL=" + oeb.GetRecurrencePattern.Interval.ToString
                         Dim rr As New List(Of String)
 
                         ' If Outlook recurs but Google has no recurrence, that counts as a change.
@@ -338,7 +338,7 @@ Partial Public Class Form1
                             eed = eed + oeb.GetRecurrencePattern().PatternEndDate.Day.ToString()
                             If oeb.AllDayEvent <> True Then
                                 Dim p = oeb.GetRecurrencePattern().PatternEndDate.Date + New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
-                                Dim q = New TimeSpan(oeb.EndUTC.Hour, oeb.EndUTC.Minute, oeb.EndUTC.Second) - New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
+                                Dim q = oeb.EndUTC - oeb.End
                                 Dim r = p + q
                                 eed = r.ToString("yyyyMMddTHHmmssZ")
                             End If
@@ -354,11 +354,11 @@ Partial Public Class Form1
                         ''Start and end date of event did not support while creating rule. so doing it manually
 
                         r1 = r1 + "RRULE:FREQ=WEEKLY;"
+                        r1 = r1 + "INTERVAL=" + oeb.GetRecurrencePattern.Interval.ToString + ";"
                         If Not oeb.GetRecurrencePattern.NoEndDate Then
                             r1 = r1 + "UNTIL=" + eed + ";"
                         End If
 
-                        r1 = r1 + "INTERVAL=" + oeb.GetRecurrencePattern.Interval.ToString + ";"
                         r1 = r1 + "BYDAY=" + getoutlookdAysmask(oeb.GetRecurrencePattern.DayOfWeekMask)
                         ''"SU,MO,TU,WE,TH,FR,SA"
 
@@ -441,7 +441,7 @@ Partial Public Class Form1
                             eed = eed + oeb.GetRecurrencePattern().PatternEndDate.Day.ToString()
                             If oeb.AllDayEvent <> True Then
                                 Dim p = oeb.GetRecurrencePattern().PatternEndDate.Date + New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
-                                Dim q = New TimeSpan(oeb.EndUTC.Hour, oeb.EndUTC.Minute, oeb.EndUTC.Second) - New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
+                                Dim q = oeb.EndUTC - oeb.End
                                 Dim r = p + q
                                 eed = r.ToString("yyyyMMddTHHmmssZ")
                             End If
@@ -458,15 +458,15 @@ Partial Public Class Form1
 
                         r1 = r1 + "RRULE:FREQ=MONTHLY;"
 
+                        r1 = r1 + "INTERVAL=" + oeb.GetRecurrencePattern.Interval.ToString + ";"
                         If Not oeb.GetRecurrencePattern.NoEndDate Then
                             r1 = r1 + "UNTIL=" + eed + ";"
                         End If
 
-                        r1 = r1 + "INTERVAL=" + oeb.GetRecurrencePattern.Interval.ToString + ";"
                         ' A nonzero Instance prefixes the week ordinal to whatever
                         ' getoutlookdAysmask returns for the day mask.
                         If oeb.GetRecurrencePattern.Instance <> 0 Then
-                            r1 = r1 + "BYDAY=" + oeb.GetRecurrencePattern.Instance.ToString + getoutlookdAysmask(oeb.GetRecurrencePattern.DayOfWeekMask) + ""
+                            r1 = r1 + "BYDAY=" + If(oeb.GetRecurrencePattern.Instance = 5, "-1", oeb.GetRecurrencePattern.Instance.ToString) + getoutlookdAysmask(oeb.GetRecurrencePattern.DayOfWeekMask) + ""
                         End If
 
                         ' BYMONTHDAY is added whenever DayOfMonth is nonzero.
@@ -536,7 +536,7 @@ Partial Public Class Form1
                             eed = eed + oeb.GetRecurrencePattern().PatternEndDate.Day.ToString()
                             If oeb.AllDayEvent <> True Then
                                 Dim p = oeb.GetRecurrencePattern().PatternEndDate.Date + New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
-                                Dim q = New TimeSpan(oeb.EndUTC.Hour, oeb.EndUTC.Minute, oeb.EndUTC.Second) - New TimeSpan(oeb.End.Hour, oeb.End.Minute, oeb.End.Second)
+                                Dim q = oeb.EndUTC - oeb.End
                                 Dim r = p + q
                                 eed = r.ToString("yyyyMMddTHHmmssZ")
                             End If
@@ -549,9 +549,6 @@ Partial Public Class Form1
                         Dim rule As Outlook.RecurrencePattern
                         rule = oeb.GetRecurrencePattern
                         r1 = r1 + "RRULE:FREQ=YEARLY"
-                        If Not oeb.GetRecurrencePattern.NoEndDate Then
-                            r1 = r1 + ";UNTIL=" + eed
-                        End If
                         Dim yearInterval As Integer = 1
                         Try
 
@@ -560,6 +557,9 @@ Partial Public Class Form1
                         ' Yearly rules always carry INTERVAL=1, whatever interval the Outlook
                         ' pattern holds.
                         r1 = r1 + ";INTERVAL=" + yearInterval.ToString
+                        If Not oeb.GetRecurrencePattern.NoEndDate Then
+                            r1 = r1 + ";UNTIL=" + eed
+                        End If
                         Dim rr As New List(Of String)
                         If geb.Recurrence Is Nothing Then
                             Return True

@@ -573,8 +573,7 @@ Partial Public Class Form1
         cnt_nc = 0
         cnt_delo = 0
         cnt_delg = 0
-        ' The scheduler is paused for the whole run. The early exits below return without
-        ' restarting it. Only a run that reaches the end starts Timer2 again.
+        ' The scheduler is paused for the whole run. Every way out of it starts Timer2 again.
         Timer2.Stop()
 
         ' Reset so that a failure flag from an earlier run does not abort this one. The Google
@@ -586,12 +585,14 @@ Partial Public Class Form1
         If (gcf1 = True) Then
             ToolStripStatusLabel1.Text = "Cant fetch Gmail events..."
             Refresh2()
+            Timer2.Start()
             Exit Sub
         End If
         ' Both calendars are fetched before the deletion checks, which compare the two sides.
         GetAllOutlookEvents()
 
         If except = 1 Then
+            Timer2.Start()
             Exit Sub
         End If
 

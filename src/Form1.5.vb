@@ -76,6 +76,7 @@ Partial Public Class Form1
             Catch ex As System.SystemException
                 ' Code to handle any exception that may occur.
                 Trace.WriteLine("Exception in CheckforDelO")
+                WriteEventErrorLog(ex.Message)
             End Try
         Next
     End Sub
@@ -288,10 +289,9 @@ Partial Public Class Form1
             Return tstr
         End If
         If lines(1).Length = 16 Then
-            ' The format's T and Z are literal characters, not specifiers, and no DateTimeStyles
-            ' are given. A trailing-Z time is therefore parsed as written with Kind Unspecified,
-            ' not converted to local time.
-            tstr = DateTime.ParseExact(lines(1), "yyyyMMddTHHmmssZ", System.Globalization.CultureInfo.InvariantCulture)
+            ' The format's T and Z are literal characters, not specifiers. AssumeUniversal reads
+            ' the trailing-Z time as UTC and gives it back as local time.
+            tstr = DateTime.ParseExact(lines(1), "yyyyMMddTHHmmssZ", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AssumeUniversal)
             Return tstr
         End If
 
@@ -314,9 +314,8 @@ Partial Public Class Form1
         Dim start As String = Nothing
         lines = rec.Split(vbCrLf)
         For i = 0 To lines.Length - 1
-            ' Only the "DTSTART;" form with parameters is matched here. If the text has DTSTART
-            ' but no such line, start stays Nothing and the Split below throws.
-            If lines(i).ToUpper.Contains("dtstart;".ToUpper) Then
+            ' Both the "DTSTART;" form with parameters and the plain "DTSTART:" form are matched.
+            If lines(i).ToUpper.Contains("dtstart;".ToUpper) Or lines(i).ToUpper.Contains("dtstart:".ToUpper) Then
                 start = lines(i).Replace("DTSTART;", "")
                 Exit For
             End If
@@ -346,7 +345,7 @@ Partial Public Class Form1
         Dim start As String = Nothing
         lines = rec.Split(vbCrLf)
         For i = 0 To lines.Length - 1
-            If lines(i).ToUpper.Contains("dtstart;".ToUpper) Then
+            If lines(i).ToUpper.Contains("dtstart;".ToUpper) Or lines(i).ToUpper.Contains("dtstart:".ToUpper) Then
                 start = lines(i).Replace("DTSTART;", "")
                 Exit For
             End If
@@ -387,6 +386,10 @@ Partial Public Class Form1
 
         If lines(1).Length = 15 Then
             tstr = DateTime.ParseExact(lines(1), "yyyyMMddTHHmmss", System.Globalization.CultureInfo.InvariantCulture)
+            Return tstr
+        End If
+        If lines(1).Length = 16 Then
+            tstr = DateTime.ParseExact(lines(1), "yyyyMMddTHHmmssZ", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AssumeUniversal)
             Return tstr
         End If
 

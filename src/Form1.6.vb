@@ -54,6 +54,8 @@ Partial Public Class Form1
             Array.Clear(eventdp2, 0, eventdp2.Length)
         End If
 
+        ' x counts the claims in eventdp2 over the whole run.
+        x = 0
         ' gev and gen are read from 1 to GmCalcnt inclusive, so both arrays need at least GmCalcnt
         ' + 1 slots.
         For i = 1 To GmCalcnt
@@ -65,9 +67,8 @@ Partial Public Class Form1
             oitem = Nothing
             Try
                 WriteEventErrorLog("Synchronizing Gmail To Outlook Event " & i.ToString & "/" & GmCalcnt.ToString & " " & gev(i))
-                ToolStripStatusLabel1.Text = "Synchronizing Gmail To Outlook Event " & (i + 1).ToString & "/" & GmCalcnt.ToString
+                ToolStripStatusLabel1.Text = "Synchronizing Gmail To Outlook Event " & i.ToString & "/" & GmCalcnt.ToString
                 Refresh2()
-                x = 0
                 index = -1
                 nxtindex = 0
                 ' This finds the first Outlook index whose key equals gev(i) and is not already
@@ -136,7 +137,7 @@ Partial Public Class Form1
                                 oitem.Start = gen(i).Start.Date
                                 oitem.AllDayEvent = True
                             End If
-                            If gen(i).Start.DateTime IsNot Nothing AndAlso gen(i).Start.TimeZone IsNot Nothing Then
+                            If gen(i).Start.DateTime IsNot Nothing Then
                                 If gen(i).Start.TimeZone IsNot Nothing Then
                                     ' If the IANA zone has no Windows equivalent, the whole sync
                                     ' stops here and later events are not processed.
@@ -157,7 +158,7 @@ Partial Public Class Form1
 
                                 oitem.Start = ev5str
 
-                                If IanatoWindows(gen(i).Start.TimeZone, gen(i).Summary) Is Nothing Then
+                                If gen(i).Start.TimeZone IsNot Nothing AndAlso IanatoWindows(gen(i).Start.TimeZone, gen(i).Summary) Is Nothing Then
                                     except = 1
                                     Exit Sub
                                 End If
@@ -415,7 +416,7 @@ Partial Public Class Form1
                 newev.Start = edt1
                 Dim edt2 As New EventDateTime
 
-                edt2.Date = Now.ToString("yyyy-MM-dd")
+                edt2.Date = Now.AddDays(1).ToString("yyyy-MM-dd")
                 newev.End = edt2
                 Dim evs As [Event]
 

@@ -59,11 +59,9 @@ Partial Public Class Form1
                     ' appointment's zone after a round trip through IANA. The offset is appended
                     ' only when the two differ.
                     If Not (fxt = typ) Then
-                        ' The custom format "K " has a trailing space because a lone "K" would be
-                        ' read as a standard format string, and .NET rejects that. Trim drops the
-                        ' space. For the local Now, K gives the machine's current UTC offset, such
-                        ' as "+02:00", not the offset of the appointment's own zone.
-                        dt1.DateTime = CusDateFormat1(oen.Start) & Trim(Now.ToString("K "))
+                        ' The offset is the machine's UTC offset on the appointment's own date,
+                        ' such as "+02:00" for a summer date at UTC+01:00 standard time.
+                        dt1.DateTime = CusDateFormat1(oen.Start) & New DateTimeOffset(oen.Start).ToString("zzz")
                     End If
                 End If
                 ' When the start zone has no IANA name, fgty is set to 1 and Exit Try leaves
@@ -82,7 +80,7 @@ Partial Public Class Form1
                 ' This applies the same zone comparison as the start, using the end zone.
                 If dt2.TimeZone Is Nothing = False Then
                     If Not (fxt2 = typ2) Then
-                        dt2.DateTime = CusDateFormat1(oen.End) & Trim(Now.ToString("K "))
+                        dt2.DateTime = CusDateFormat1(oen.End) & New DateTimeOffset(oen.End).ToString("zzz")
                     End If
                 End If
                 ' The same rule applies to the end zone. A start zone that mapped does not save an
@@ -152,7 +150,7 @@ Partial Public Class Form1
                         If (oen.AllDayEvent = False) Then
 
                             Dim olend1 As DateTime = oen.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
-                            Dim diff_timespan2 As TimeSpan = New TimeSpan(oen.EndUTC.Hour, oen.EndUTC.Minute, oen.EndUTC.Second) - New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
+                            Dim diff_timespan2 As TimeSpan = oen.EndUTC - oen.End
                             Dim puty As DateTime = olend1 + diff_timespan2
                             ' T and Z are not custom format specifiers, so both are written
                             ' literally.
@@ -222,7 +220,7 @@ Partial Public Class Form1
                         If (oen.AllDayEvent = False) Then
 
                             Dim olend2 As DateTime = oen.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
-                            Dim diff_timespan As TimeSpan = New TimeSpan(oen.EndUTC.Hour, oen.EndUTC.Minute, oen.EndUTC.Second) - New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
+                            Dim diff_timespan As TimeSpan = oen.EndUTC - oen.End
                             Dim puty As DateTime = olend2 + diff_timespan
                             Dim extendedDateTimeFormat As String = "yyyyMMddTHHmmssZ"
                             ecz2 = puty.ToString(extendedDateTimeFormat)
@@ -292,7 +290,7 @@ Partial Public Class Form1
                         If (oen.AllDayEvent = False) Then
 
                             Dim olend3 As DateTime = oen.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
-                            Dim diff_timespan3 As TimeSpan = New TimeSpan(oen.EndUTC.Hour, oen.EndUTC.Minute, oen.EndUTC.Second) - New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
+                            Dim diff_timespan3 As TimeSpan = oen.EndUTC - oen.End
                             Dim puty3 As DateTime = olend3 + diff_timespan3
                             Dim extendedDateTimeFormat As String = "yyyyMMddTHHmmssZ"
                             ecz2 = puty3.ToString(extendedDateTimeFormat)
@@ -341,7 +339,7 @@ Partial Public Class Form1
                             Case Else
                                 ' For any other mask, the instance number is written straight
                                 ' before the text from getoutlookdAysmask, with no BYSETPOS.
-                                st = st & "BYDAY=" & oen.GetRecurrencePattern.Instance.ToString & getoutlookdAysmask(oen.GetRecurrencePattern.DayOfWeekMask)
+                                st = st & "BYDAY=" & If(oen.GetRecurrencePattern.Instance = 5, "-1", oen.GetRecurrencePattern.Instance.ToString) & getoutlookdAysmask(oen.GetRecurrencePattern.DayOfWeekMask)
                         End Select
                     End If
 
@@ -401,7 +399,7 @@ Partial Public Class Form1
                         If (oen.AllDayEvent = False) Then
 
                             Dim olend4 As DateTime = oen.GetRecurrencePattern.PatternEndDate.Date + New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
-                            Dim diff_timespan4 As TimeSpan = New TimeSpan(oen.EndUTC.Hour, oen.EndUTC.Minute, oen.EndUTC.Second) - New TimeSpan(oen.End.Hour, oen.End.Minute, oen.End.Second)
+                            Dim diff_timespan4 As TimeSpan = oen.EndUTC - oen.End
                             Dim puty4 As DateTime = olend4 + diff_timespan4
                             Dim extendedDateTimeFormat As String = "yyyyMMddTHHmmssZ"
                             ecz2 = puty4.ToString(extendedDateTimeFormat)
@@ -474,15 +472,16 @@ Partial Public Class Form1
                 ' etry.Id names the target calendar, and its TimeZone also fed the zone comparison
                 ' above.
                 Dim result As Google.Apis.Calendar.v3.Data.Event = serv1.Events.Insert(parameter, etry.Id).Fetch()
+                parameter.Id = result.Id
                 Trace.WriteLine(" inserted  in Gmail Event" & oen.Subject.ToString)
                 ' The count rises as soon as the insert returns, even if writing the id to the
                 ' appointment fails afterwards.
                 cnte_ok = cnte_ok + 1
                 Dim counti As Integer = oen.UserProperties.Count
-                ' Every user property is removed, not only an earlier Lid. The loop counts down
-                ' because the collection is 1-based and shifts on each Remove.
+                ' Only an earlier Lid is removed; other user properties stay. The loop counts
+                ' down because the collection is 1-based and shifts on each Remove.
                 While counti >= 1
-                    oen.UserProperties.Remove(counti)
+                    If oen.UserProperties(counti).Name = "Lid" Then oen.UserProperties.Remove(counti)
                     counti = counti - 1
                 End While
                 ' The appointment keeps the online event id in a text property named "Lid". Save

@@ -30,13 +30,15 @@ Partial Public Class Form1
                 End If
                 ' mf is resolved once and then reused, so a later change of ComboBox4 does not
                 ' move events to another folder. ofid must line up index for index with the
-                ' ComboBox4 items. If the lookup fails here, mf stays Nothing and the Items.Add
-                ' call below fails into the outer NullReferenceException handler.
+                ' ComboBox4 items. If the lookup fails here, the error is logged, mf stays Nothing
+                ' and the Items.Add call below fails into the outer NullReferenceException handler.
                 If mf Is Nothing Then
                     mf = ns.GetFolderFromID(ofid(ComboBox4.SelectedIndex))
                 End If
             Catch ecexc As NullReferenceException
+                WriteEventErrorLog("Outlook Calendar Error.." & ecexc.Message)
             Catch exc As SystemException
+                WriteEventErrorLog("Outlook Calendar Error.." & exc.Message)
             End Try
 
             appt = app1.CreateItem(OlItemType.olAppointmentItem)

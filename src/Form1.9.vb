@@ -865,7 +865,7 @@ Partial Public Class Form1
         "Hawaiian Standard Time",
         "Eastern Standard Time",
         "Pacific Standard Time",
-        "Eastern Standard Time"}
+        "SA Western Standard Time"}
 
         ' Array.IndexOf compares with string equality and returns the first matching index, or -1
         ' when nothing matches. A Nothing or empty val matches no entry and takes the logging path

@@ -7,7 +7,7 @@ dotnet build tests/WindowsApplication1.Tests.vbproj -c Release -nologo -v q || e
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.22.0/tools/nunit3-console.exe"
 log="$(mktemp)"
 cd tests/bin/Release/net48
-MONO_IOMAP=all HOME="$(mktemp -d)" xvfb-run -a -s "-screen 0 1024x768x24 -noreset" \
+MONO_IOMAP=all TZ=Europe/Amsterdam HOME="$(mktemp -d)" xvfb-run -a -s "-screen 0 1024x768x24 -noreset" \
     mono "$runner" WindowsApplication1.Tests.dll --inprocess --noresult > "$log" 2>&1
 status=$?
 sed -n '/Errors, Failures and Warnings/,/Run Settings/p' "$log"

@@ -54,7 +54,7 @@ Namespace Global.Microsoft.Office.Interop.Outlook
             {"China Standard Time", "Asia/Shanghai"}, {"Tokyo Standard Time", "Asia/Tokyo"},
             {"AUS Eastern Standard Time", "Australia/Sydney"}, {"Eastern Standard Time", "America/New_York"},
             {"Central Standard Time", "America/Chicago"}, {"Mountain Standard Time", "America/Denver"},
-            {"Pacific Standard Time", "America/Los_Angeles"}}
+            {"Pacific Standard Time", "America/Los_Angeles"}, {"SA Western Standard Time", "America/La_Paz"}}
 
         Friend Function Root() As String
             Dim dir As String = Environment.GetEnvironmentVariable("OUTLOOK_STUB_DIR")
@@ -420,6 +420,11 @@ Namespace Global.Microsoft.Office.Interop.Outlook
         Public Sub Remove(ByVal index As Integer)
             list.RemoveAt(index - 1)
         End Sub
+
+        ' The property with that name, or Nothing.
+        Public Function Find(ByVal name As String) As UserProperty
+            Return list.FirstOrDefault(Function(p) p.Name = name)
+        End Function
     End Class
 
     Public Class Recipient
@@ -458,6 +463,7 @@ Namespace Global.Microsoft.Office.Interop.Outlook
     Public Class RecurrencePattern
         Private endDate As Date
         Private count As Integer
+        Private Shared ReadOnly NoEnd As New Date(4501, 12, 31)
 
         <XmlIgnore> Friend Item As AppointmentItem
 
@@ -490,9 +496,11 @@ Namespace Global.Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        ' With a count of occurrences, the end is the day of the last one.
+        ' With a count of occurrences, the end is the day of the last one; with no end, Outlook's
+        ' far date 4501-12-31.
         Public Property PatternEndDate As Date
             Get
+                If count = 0 AndAlso NoEndDate Then Return NoEnd
                 If count = 0 OrElse Item Is Nothing Then Return endDate
                 Dim d As Date = Item.Start.Date
                 Dim seen As Integer = 0
@@ -505,7 +513,7 @@ Namespace Global.Microsoft.Office.Interop.Outlook
             End Get
             Set(ByVal value As Date)
                 endDate = value.Date
-                If value <> Date.MinValue Then NoEndDate = False
+                If value <> Date.MinValue AndAlso value <> NoEnd Then NoEndDate = False
             End Set
         End Property
 
