@@ -47,4 +47,20 @@ Public Class GoogleTests
         Assert.That(Field("gcf1"), [Is].False)
         Assert.That(WindowsApplication1.My.MySettings.Default.RefreshToken, [Is].Not.Empty.And.Not.EqualTo("kept"))
     End Sub
+    <Test>
+    Public Sub RecurrenceTextIsReadInEachForm()
+        Start()
+        Assert.That(Form.GetRecurrenceStart("DTSTART:20270112T090000Z"), [Is].EqualTo(New Date(2027, 1, 12, 10, 0, 0)))
+        Assert.That(Form.GetRecurrenceEnd("DTEND:20270112T100000Z"), [Is].EqualTo(New Date(2027, 1, 12, 11, 0, 0)))
+        Assert.That({Form.GetRecurrenceStartDate("DTSTART:20270312"), Form.GetRecurrenceStartMonth("DTSTART:20270312")}, [Is].EqualTo({12, 3}))
+    End Sub
+
+    <Test>
+    Public Sub TheInstanceCheckUsesTheChosenCalendarAndTimedInstances()
+        WriteGoogleCalendar(GoogleEvent("s_1", "Instance", Today.AddDays(1).AddHours(9)).Replace(Today.AddDays(1).AddHours(10).ToString("yyyy-MM-dd'T'HH:mm:ss"), Today.AddDays(1).AddHours(12).ToString("yyyy-MM-dd'T'HH:mm:ss")))
+        Start()
+        Assert.That(AnswerMessageBoxes(AddressOf Form.GetAllGmlEvents), [Is].EqualTo(2))
+        Assert.That(CType(Field("etry"), Google.Apis.Calendar.v3.Data.CalendarListEntry).Id, [Is].EqualTo("work"))
+    End Sub
+
 End Class

@@ -39,4 +39,22 @@ Public Class OutlookTests
         Assert.That(CType(Field("oen"), String()).Take(3), Has.All.StartWith("Personal Folders/Calendar/"))
         Assert.That(Log(), Does.Contain("Skipped Recurring Events not within 30 days : 1"))
     End Sub
+    <Test>
+    Public Sub AnAllDaySeriesIsFoundFromAStartWithATimeOfDay()
+        Dim daily = AddAppointment("Daily day", Today.AddDays(-3), TimeSpan.FromDays(1))
+        daily.AllDayEvent = True
+        daily.GetRecurrencePattern().RecurrenceType = Microsoft.Office.Interop.Outlook.OlRecurrenceType.olRecursDaily
+        daily.Save()
+        Start()
+        Assert.That(Form.CheckRecurrenceinInterval(OutlookItems().Single(), Today.AddHours(9), Today.AddDays(30)), [Is].True)
+    End Sub
+
+    <Test>
+    Public Sub EachWindowsZoneGivesAZoneWithItsOwnRules()
+        Start()
+        Dim zones = {"Middle East Standard Time", "AUS Central Standard Time", "Canada Central Standard Time", "Tonga Standard Time", "Central Asia Standard Time", "Fiji Standard Time"}
+        Assert.That(zones.Select(Function(z) Form.WindowstoIana(z, "")),
+                    [Is].EqualTo({"Asia/Beirut", "Australia/Darwin", "America/Regina", "Pacific/Tongatapu", "Asia/Almaty", "Pacific/Fiji"}))
+    End Sub
+
 End Class

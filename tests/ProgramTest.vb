@@ -30,6 +30,7 @@ Public MustInherit Class ProgramTest
     <TearDown>
     Public Sub CloseProgram()
         WindowsApplication1.My.MyProject.Forms.Form1 = Nothing
+        File.WriteAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, ConfigText)
         Directory.Delete(StoreDir, True)
     End Sub
 

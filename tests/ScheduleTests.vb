@@ -77,4 +77,17 @@ Public Class ScheduleTests
         Pump(2)
         Assert.That(Log(), Does.Contain("Synchronized : "))
     End Sub
+    <Test>
+    Public Sub AFailedFetchLeavesTheScheduleRunning()
+        Start()
+        Directory.Delete(Path.Combine(StoreDir, "outlook", "Personal Folders", "Calendar"), True)
+        Form.Button9.PerformClick()
+        Assert.That(Form.ToolStripStatusLabel1.Text, Does.StartWith("Unable to connect"))
+        Assert.That(Form.Timer2.Enabled, [Is].True)
+        File.Delete(Path.Combine(GoogleDir, "work.xml"))
+        Form.Button9.PerformClick()
+        Assert.That(Form.ToolStripStatusLabel1.Text, [Is].EqualTo("Cant fetch Gmail events..."))
+        Assert.That(Form.Timer2.Enabled, [Is].True)
+    End Sub
+
 End Class

@@ -184,4 +184,100 @@ Public Class SyncTests
         Form.Button9.PerformClick()
         Assert.That(Form.ToolStripStatusLabel1.Text, Does.StartWith("Google Calendar is not selected"))
     End Sub
+    ' Changes the item's location a second later, so that both ways the Outlook side is the newer one.
+    Private Sub MoveAndSync(ByVal subject As String, ByVal room As String)
+        Threading.Thread.Sleep(1100)
+        Dim item = OutlookNamed(subject)
+        item.Location = room
+        item.Save()
+        Form.Button9.PerformClick()
+    End Sub
+
+    <Test>
+    Public Sub ASeriesEndingAfterMidnightUtcKeepsItsUntilDay()
+        Dim late = AddAppointment("Late", Today.AddDays(1).AddMinutes(15), TimeSpan.FromMinutes(30))
+        late.GetRecurrencePattern().RecurrenceType = Outlook.OlRecurrenceType.olRecursDaily
+        late.GetRecurrencePattern().PatternEndDate = Today.AddDays(5)
+        late.Save()
+        Dim until As String = Today.AddDays(5).AddMinutes(45).ToUniversalTime().ToString("yyyyMMdd'T'HHmmss'Z'")
+        Dim rule As String = "RRULE:FREQ=DAILY;INTERVAL=1;UNTIL=" & until
+        Start()
+        Form.Button9.PerformClick()
+        Assert.That(GoogleNamed("Late").Recurrence, [Is].EqualTo({rule}))
+        Form.Button9.PerformClick()
+        Assert.That(Form.ToolStripStatusLabel1.Text, Does.StartWith("Synchronized : 0/1  Failed : 0/1 NotUpdated:1/1"))
+        MoveAndSync("Late", "Room 2")
+        Form.RadioButton5.Checked = True
+        MoveAndSync("Late", "Room 3")
+        Assert.That({GoogleNamed("Late").Location, GoogleNamed("Late").Recurrence.Single()}, [Is].EqualTo({"Room 3", rule}))
+    End Sub
+
+    <Test>
+    Public Sub AnEventInAnotherZoneThanTheCalendarKeepsItsTimeAcrossDaylightSaving()
+        File.WriteAllText(Path.Combine(GoogleDir, "work.xml"), "<Calendar Id=""work"" Summary=""Work"" TimeZone=""Europe/London"" />")
+        Dim amsterdam = TimeZoneInfo.FindSystemTimeZoneById("Europe/Amsterdam")
+        Dim first As Date = If(amsterdam.IsDaylightSavingTime(Today), New Date(Today.Year - 1, 1, 5, 10, 0, 0), New Date(Today.Year - 1, 7, 6, 10, 0, 0))
+        Dim weekly = AddAppointment("Weekly", first, TimeSpan.FromHours(1))
+        weekly.GetRecurrencePattern().RecurrenceType = Outlook.OlRecurrenceType.olRecursWeekly
+        weekly.Save()
+        Dim utc As Date = TimeZoneInfo.ConvertTimeToUtc(first, amsterdam)
+        Dim startUtc As Func(Of Date) = Function() DateTimeOffset.Parse(GoogleNamed("Weekly").Start.DateTime).UtcDateTime
+        Start()
+        Form.Button9.PerformClick()
+        Assert.That(startUtc(), [Is].EqualTo(utc))
+        Form.Button9.PerformClick()
+        Assert.That(Form.ToolStripStatusLabel1.Text, Does.StartWith("Synchronized : 0/1  Failed : 0/1 NotUpdated:1/1"))
+        MoveAndSync("Weekly", "Room 2")
+        Assert.That(startUtc(), [Is].EqualTo(utc))
+        Form.RadioButton5.Checked = True
+        MoveAndSync("Weekly", "Room 3")
+        Assert.That({startUtc(), GoogleNamed("Weekly").Location}, [Is].EqualTo({utc, "Room 3"}))
+    End Sub
+
+    <Test>
+    Public Sub OtherUserPropertiesOfAnAppointmentStay()
+        Dim item = AddAppointment("Meeting", Today.AddDays(3).AddHours(10), TimeSpan.FromHours(1))
+        item.UserProperties.Add("Colour", Outlook.OlUserPropertyType.olText).Value = "red"
+        item.Save()
+        Start()
+        Form.Button9.PerformClick()
+        Form.Button9.PerformClick()
+        MoveAndSync("Meeting", "Room 2")
+        Form.RadioButton5.Checked = True
+        MoveAndSync("Meeting", "Room 3")
+        Dim props = OutlookNamed("Meeting").UserProperties
+        Assert.That(GoogleEvents().Select(Function(e) e.Location), [Is].EqualTo({"Room 3"}))
+        Assert.That({props.Count, props.Find("Colour").Value, props.Find("Lid").Value}, [Is].EqualTo({2, "red", GoogleEvents().Single().Id}))
+    End Sub
+
+    <Test>
+    Public Sub AMonthlySeriesOnTheLastWeekdayAsksForTheLastOne()
+        Dim monthEnd As Date = New Date(Today.AddDays(1).Year, Today.AddDays(1).Month, 1).AddMonths(1).AddDays(-1)
+        Dim day As Date = If(monthEnd > Today.AddDays(29), monthEnd.AddDays(-2), monthEnd)
+        Dim monthly = AddAppointment("Last one", day.AddHours(10), TimeSpan.FromHours(1))
+        monthly.GetRecurrencePattern().RecurrenceType = Outlook.OlRecurrenceType.olRecursMonthNth
+        monthly.GetRecurrencePattern().DayOfWeekMask = CType(1 << day.DayOfWeek, Outlook.OlDaysOfWeek)
+        monthly.GetRecurrencePattern().Instance = 5
+        monthly.Save()
+        Start()
+        Form.Button9.PerformClick()
+        Assert.That(GoogleNamed("Last one").Recurrence, [Is].EqualTo({"RRULE:FREQ=MONTHLY;INTERVAL=1;BYDAY=-1" & {"SU", "MO", "TU", "WE", "TH", "FR", "SA"}(day.DayOfWeek)}))
+        Form.Button9.PerformClick()
+        Assert.That(Form.ToolStripStatusLabel1.Text, Does.StartWith("Synchronized : 0/1  Failed : 0/1 NotUpdated:1/1"))
+    End Sub
+
+    <Test>
+    Public Sub AGoogleStartWithOnlyAnOffsetMovesTheAppointment()
+        WriteGoogleCalendar(GoogleEvent("g1", "Talk", Today.AddDays(2).AddHours(9)))
+        Start()
+        Form.RadioButton3.Checked = True
+        Form.Button9.PerformClick()
+        Dim moved As String = "<Event><Id>g1</Id><Summary>Talk</Summary><Start><DateTime>" & New DateTimeOffset(Today.AddDays(2).AddHours(11)).ToString("yyyy-MM-dd'T'HH:mm:sszzz") &
+            "</DateTime></Start><End><DateTime>" & New DateTimeOffset(Today.AddDays(2).AddHours(12)).ToString("yyyy-MM-dd'T'HH:mm:sszzz") & "</DateTime></End></Event>"
+        WriteGoogleCalendar(moved)
+        Form.Button9.PerformClick()
+        Dim talk = OutlookNamed("Talk")
+        Assert.That({talk.Start, talk.End}, [Is].EqualTo({Today.AddDays(2).AddHours(11), Today.AddDays(2).AddHours(12)}))
+    End Sub
+
 End Class

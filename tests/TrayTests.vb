@@ -40,4 +40,20 @@ Public Class TrayTests
         Pump(4)
         Assert.That(notice.Visible, [Is].False)
     End Sub
+    <Test>
+    Public Sub CommentsInTheConfigFileDoNotStopTheProxySave()
+        Dim config As New XmlDocument()
+        config.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        config.DocumentElement.PrependChild(config.CreateComment(" settings "))
+        config.SelectSingleNode("/configuration/system.net").PrependChild(config.CreateComment(" proxy "))
+        config.Save(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        Start()
+        Form.TabControl1.SelectedTab = Form.TabPage4
+        Form.ComboBox8.SelectedIndex = 1
+        Form.TextBox7.Text = "http://localhost:3128"
+        Form.Button22.PerformClick()
+        config.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        Assert.That(config.SelectSingleNode("/configuration/system.net/defaultProxy/proxy/@proxyaddress").Value, [Is].EqualTo("http://localhost:3128"))
+    End Sub
+
 End Class
