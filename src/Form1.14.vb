@@ -227,7 +227,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = e.EndUTC - e.End
+                                            tsp3 = tsp2 - tsp1 + (e.EndUTC.Date - e.End.Date)
 
                                             sumdate = sumdate1 + tsp3
                                             ' T and Z are not .NET format specifiers, so they
@@ -309,7 +309,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = e.EndUTC - e.End
+                                            tsp3 = tsp2 - tsp1 + (e.EndUTC.Date - e.End.Date)
                                             sumdate = sumdate1 + tsp3
                                             newdate = sumdate.ToString("yyyyMMddTHHmmssZ")
                                         End If
@@ -388,7 +388,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = e.EndUTC - e.End
+                                            tsp3 = tsp2 - tsp1 + (e.EndUTC.Date - e.End.Date)
                                             sumdate = sumdate1 + tsp3
                                             newdate = sumdate.ToString("yyyyMMddTHHmmssZ")
                                         End If
@@ -500,7 +500,7 @@ Partial Public Class Form1
 
                                             tsp2 = New TimeSpan(e.EndUTC.Hour, e.EndUTC.Minute, e.EndUTC.Second)
                                             tsp1 = New TimeSpan(e.End.Hour, e.End.Minute, e.End.Second)
-                                            tsp3 = e.EndUTC - e.End
+                                            tsp3 = tsp2 - tsp1 + (e.EndUTC.Date - e.End.Date)
                                             sumdate = sumdate1 + tsp3
                                             newdate = sumdate.ToString("yyyyMMddTHHmmssZ")
                                         End If

@@ -207,6 +207,7 @@ Public Class SyncTests
         Form.Button9.PerformClick()
         Assert.That(Form.ToolStripStatusLabel1.Text, Does.StartWith("Synchronized : 0/1  Failed : 0/1 NotUpdated:1/1"))
         MoveAndSync("Late", "Room 2")
+        Assert.That(GoogleNamed("Late").Recurrence, [Is].EqualTo({rule}))
         Form.RadioButton5.Checked = True
         MoveAndSync("Late", "Room 3")
         Assert.That({GoogleNamed("Late").Location, GoogleNamed("Late").Recurrence.Single()}, [Is].EqualTo({"Room 3", rule}))
