@@ -30,9 +30,9 @@ Partial Public Class Form1
             parameter.Summary = oen.Subject
 
 
-            ' 2 is olBusy. Free, tentative and out-of-office items all become transparent, so only
-            ' busy items block time in the online calendar.
-            If oen.BusyStatus = 2 Then
+            ' Free, tentative and out-of-office items all become transparent, so only busy items
+            ' block time in the online calendar.
+            If oen.BusyStatus = outlook.OlBusyStatus.olBusy Then
                 parameter.Transparency = "opaque"
             Else
                 parameter.Transparency = "transparent"
@@ -98,9 +98,7 @@ Partial Public Class Form1
 
             If oen.IsRecurring Then
 
-                ' RecurrenceType values follow OlRecurrenceType: 0 is daily, 1 weekly, 2 monthly,
-                ' 3 month-nth and 5 yearly.
-                If oen.GetRecurrencePattern.RecurrenceType = 0 Then
+                If oen.GetRecurrencePattern.RecurrenceType = outlook.OlRecurrenceType.olRecursDaily Then
                     Dim czc As String = ""
                     czc = oen.Start.Year.ToString
                     If oen.Start.Month < 10 Then
@@ -177,7 +175,7 @@ Partial Public Class Form1
                     parameter.Recurrence = New List(Of String)
                     parameter.Recurrence.Add(st)
 
-                ElseIf oen.GetRecurrencePattern.RecurrenceType = 1 Then
+                ElseIf oen.GetRecurrencePattern.RecurrenceType = outlook.OlRecurrenceType.olRecursWeekly Then
                     Dim czc As String = ""
                     czc = oen.Start.Year.ToString
                     If oen.Start.Month < 10 Then
@@ -246,7 +244,7 @@ Partial Public Class Form1
 
 
                     parameter.Recurrence = (list11)
-                ElseIf oen.GetRecurrencePattern.RecurrenceType = 2 Or oen.GetRecurrencePattern.RecurrenceType = 3 Then
+                ElseIf oen.GetRecurrencePattern.RecurrenceType = outlook.OlRecurrenceType.olRecursMonthly Or oen.GetRecurrencePattern.RecurrenceType = outlook.OlRecurrenceType.olRecursMonthNth Then
                     Trace.WriteLine(oen.GetRecurrencePattern.RecurrenceType)
 
                     Dim czc As String = ""
@@ -355,7 +353,7 @@ Partial Public Class Form1
                     parameter.Recurrence.Add(st)
 
 
-                ElseIf oen.GetRecurrencePattern.RecurrenceType = 5 Then
+                ElseIf oen.GetRecurrencePattern.RecurrenceType = outlook.OlRecurrenceType.olRecursYearly Then
 
                     Dim czc As String = ""
                     czc = oen.Start.Year.ToString

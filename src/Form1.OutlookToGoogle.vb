@@ -74,9 +74,9 @@ Partial Public Class Form1
                         gen(Exev).Summary = ev.Subject
 
 
-                        ' Only Busy (2 in OlBusyStatus) blocks time. Free, Tentative and Out of
-                        ' Office all go out as transparent.
-                        If ev.BusyStatus = 2 Then
+                        ' Only Busy blocks time. Free, Tentative and Out of Office all go out as
+                        ' transparent.
+                        If ev.BusyStatus = Microsoft.Office.Interop.Outlook.OlBusyStatus.olBusy Then
                             gen(Exev).Transparency = "opaque"
                         Else
                             gen(Exev).Transparency = "transparent"
