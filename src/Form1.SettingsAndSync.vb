@@ -210,7 +210,7 @@ Partial Public Class Form1
     Public Sub LoadSchedinfo()
 
         Label11.Text = ""
-        Dim enon, inton, fldron, gdron, syncon, dlgon, dlooon, dlboon, updmon, s5, s6, s7, s8, s9, entyon, scthron, fgtmon, s12, s13 As String
+        Dim advon, cliidon, cliscton, scfgon, entyon, scthron, scmnon, skipatton As String
         Dim noton, ofidon As String
         If File.Exists(Application.UserAppDataPath + "\\SchedInfo.xml") Then
             Dim doc As New XmlDocument
@@ -252,21 +252,21 @@ Partial Public Class Form1
 
             entyon = xnList(0).ChildNodes(12).InnerText
             scthron = xnList(0).ChildNodes(13).InnerText
-            fgtmon = xnList(0).ChildNodes(14).InnerText
-            s9 = xnList(0).ChildNodes(15).InnerText
+            scmnon = xnList(0).ChildNodes(14).InnerText
+            scfgon = xnList(0).ChildNodes(15).InnerText
 
-            fldron = xnList(0).ChildNodes(16).InnerText
-            gdron = xnList(0).ChildNodes(17).InnerText
-            syncon = xnList(0).ChildNodes(18).InnerText
+            advon = xnList(0).ChildNodes(16).InnerText
+            cliidon = xnList(0).ChildNodes(17).InnerText
+            cliscton = xnList(0).ChildNodes(18).InnerText
 
-            If fldron = "True" Then
+            If advon = "True" Then
                 CheckBox13.Checked = True
             Else
                 CheckBox13.Checked = False
             End If
             ChkAdvSettings()
-            TextBox10.Text = gdron
-            TextBox11.Text = syncon
+            TextBox10.Text = cliidon
+            TextBox11.Text = cliscton
 
             ' Kept so SaveSchedinfo can tell whether the advanced flag was changed in this
             ' session.
@@ -275,8 +275,8 @@ Partial Public Class Form1
             ' The saved client id and secret are used only with the advanced option on; otherwise
             ' the built-in defaults apply.
             If CheckBox13.Checked Then
-                Cliid = gdron
-                CliSct = syncon
+                Cliid = cliidon
+                CliSct = cliscton
             Else
                 Cliid = dCliid
                 CliSct = dCliSct
@@ -303,8 +303,8 @@ Partial Public Class Form1
                 ' Index 19 sits inside a Try. A file without SkipAttendee makes ChildNodes(19)
                 ' return Nothing, and the NullReferenceException is caught, so CheckBox18 keeps
                 ' its current state.
-                s13 = xnList(0).ChildNodes(19).InnerText()
-                If s13 = "True" Then
+                skipatton = xnList(0).ChildNodes(19).InnerText()
+                If skipatton = "True" Then
                     CheckBox18.Checked = True
                 Else
                     CheckBox18.Checked = False
@@ -357,11 +357,11 @@ Partial Public Class Form1
             If ComboBox5.Items.IndexOf((scthron)) <> -1 Then
                 ComboBox5.Text = scthron
             End If
-            If ComboBox6.Items.IndexOf((fgtmon)) <> -1 Then
-                ComboBox6.Text = fgtmon
+            If ComboBox6.Items.IndexOf((scmnon)) <> -1 Then
+                ComboBox6.Text = scmnon
             End If
-            If ComboBox7.Items.IndexOf((s9)) <> -1 Then
-                ComboBox7.Text = s9
+            If ComboBox7.Items.IndexOf((scfgon)) <> -1 Then
+                ComboBox7.Text = scfgon
             End If
 
             If DelGS = "True" Then
