@@ -42,7 +42,7 @@ Partial Class Form1
     Private components As System.ComponentModel.IContainer
 
     Dim Version As String
-    Dim Lstsynctime, LastSyncRes, enb, SType, DolfG, offgdr, FoldO, DelGS, DelOS, DelBT, Upcmg As String
+    Dim Lstsynctime, LastSyncRes, enb, SType, FoldG, offgdr, FoldO, DelGS, DelOS, DelBT, Upcmg As String
     Dim Cliid, CliSct, dCliid, dCliSct, clttyo As String
     Dim ofcnt, flgdelw, cnt_nc, cnte_mfd, mhgt, chtr, cepto, rcnt, tcnt As Integer
     Dim eventdp() As String
@@ -111,7 +111,7 @@ Partial Class Form1
         pwd = ""
         FoldO = ""
         offgdr = ""
-        DolfG = ""
+        FoldG = ""
         SType = ""
         DelGS = ""
         DelOS = ""

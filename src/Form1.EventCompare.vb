@@ -359,7 +359,7 @@ Partial Public Class Form1
                             r1 = r1 + "UNTIL=" + eed + ";"
                         End If
 
-                        r1 = r1 + "BYDAY=" + getoutlookdAysmask(oeb.GetRecurrencePattern.DayOfWeekMask)
+                        r1 = r1 + "BYDAY=" + getoutlookDaysmask(oeb.GetRecurrencePattern.DayOfWeekMask)
                         ''"SU,MO,TU,WE,TH,FR,SA"
 
                         Dim rr As New List(Of String)
@@ -464,9 +464,9 @@ Partial Public Class Form1
                         End If
 
                         ' A nonzero Instance prefixes the week ordinal to whatever
-                        ' getoutlookdAysmask returns for the day mask.
+                        ' getoutlookDaysmask returns for the day mask.
                         If oeb.GetRecurrencePattern.Instance <> 0 Then
-                            r1 = r1 + "BYDAY=" + If(oeb.GetRecurrencePattern.Instance = 5, "-1", oeb.GetRecurrencePattern.Instance.ToString) + getoutlookdAysmask(oeb.GetRecurrencePattern.DayOfWeekMask) + ""
+                            r1 = r1 + "BYDAY=" + If(oeb.GetRecurrencePattern.Instance = 5, "-1", oeb.GetRecurrencePattern.Instance.ToString) + getoutlookDaysmask(oeb.GetRecurrencePattern.DayOfWeekMask) + ""
                         End If
 
                         ' BYMONTHDAY is added whenever DayOfMonth is nonzero.

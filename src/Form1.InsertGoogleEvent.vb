@@ -235,7 +235,7 @@ Partial Public Class Form1
                     If oen.GetRecurrencePattern.NoEndDate = 0 Then
                         st = st & "UNTIL=" & ecz2 & ";"
                     End If
-                    st = st & "BYDAY=" & getoutlookdAysmask(oen.GetRecurrencePattern.DayOfWeekMask)
+                    st = st & "BYDAY=" & getoutlookDaysmask(oen.GetRecurrencePattern.DayOfWeekMask)
                     Trace.WriteLine("")
 
                     Dim list11 As New List(Of String)
@@ -336,8 +336,8 @@ Partial Public Class Form1
                                 End If
                             Case Else
                                 ' For any other mask, the instance number is written straight
-                                ' before the text from getoutlookdAysmask, with no BYSETPOS.
-                                st = st & "BYDAY=" & If(oen.GetRecurrencePattern.Instance = 5, "-1", oen.GetRecurrencePattern.Instance.ToString) & getoutlookdAysmask(oen.GetRecurrencePattern.DayOfWeekMask)
+                                ' before the text from getoutlookDaysmask, with no BYSETPOS.
+                                st = st & "BYDAY=" & If(oen.GetRecurrencePattern.Instance = 5, "-1", oen.GetRecurrencePattern.Instance.ToString) & getoutlookDaysmask(oen.GetRecurrencePattern.DayOfWeekMask)
                         End Select
                     End If
 

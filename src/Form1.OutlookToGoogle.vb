@@ -291,7 +291,7 @@ Partial Public Class Form1
                                 If ev.GetRecurrencePattern.NoEndDate = False Then
                                     std = std & "UNTIL=" & enu & ";"
                                 End If
-                                std = std & "BYDAY=" & getoutlookdAysmask(ev.GetRecurrencePattern.DayOfWeekMask)
+                                std = std & "BYDAY=" & getoutlookDaysmask(ev.GetRecurrencePattern.DayOfWeekMask)
 
                                 If gen(Exev).Recurrence Is Nothing Then
                                     gen(Exev).Recurrence = New List(Of String)()
@@ -385,8 +385,8 @@ Partial Public Class Form1
                                     Else
                                         ' For any other day set, the instance number is written in
                                         ' front of the day code. Instance 2 gives "BYDAY=2"
-                                        ' followed by the code from getoutlookdAysmask.
-                                        std = std & "BYDAY=" & If(ev.GetRecurrencePattern.Instance = 5, "-1", ev.GetRecurrencePattern.Instance.ToString) & getoutlookdAysmask(ev.GetRecurrencePattern.DayOfWeekMask)
+                                        ' followed by the code from getoutlookDaysmask.
+                                        std = std & "BYDAY=" & If(ev.GetRecurrencePattern.Instance = 5, "-1", ev.GetRecurrencePattern.Instance.ToString) & getoutlookDaysmask(ev.GetRecurrencePattern.DayOfWeekMask)
                                     End If
                                 End If
 

@@ -105,7 +105,7 @@ Partial Public Class Form1
         If ComboBox3.Text IsNot Nothing And ComboBox3.Text <> "" Then
             nodegdrt = doc.CreateTextNode(ComboBox3.Text)
         Else
-            nodegdrt = doc.CreateTextNode(DolfG)
+            nodegdrt = doc.CreateTextNode(FoldG)
         End If
 
         ' Stays empty when no radio button in the group is checked. The loader then leaves the
@@ -223,14 +223,14 @@ Partial Public Class Form1
             enb = xnList(0).ChildNodes(0).InnerText()
             int = xnList(0).ChildNodes(1).InnerText()
             FoldO = xnList(0).ChildNodes(2).InnerText()
-            DolfG = xnList(0).ChildNodes(3).InnerText()
+            FoldG = xnList(0).ChildNodes(3).InnerText()
             SType = xnList(0).ChildNodes(4).InnerText()
             DelGS = xnList(0).ChildNodes(5).InnerText()
             DelOS = xnList(0).ChildNodes(6).InnerText()
             DelBT = xnList(0).ChildNodes(7).InnerText()
             Upcmg = xnList(0).ChildNodes(8).InnerText()
 
-            Label27.Text = DolfG
+            Label27.Text = FoldG
 
             If Label27.Text Is Nothing Or Label27.Text = "" Then
                 Label27.Text = "Calendar not Saved."
@@ -484,7 +484,7 @@ Partial Public Class Form1
     ''' prepended, so the result reads Sunday first. For example, 42 gives "MO,WE,FR", and 0 gives
     ''' "". The mask is expected to be 0 to 127.
     ''' </summary>
-    Public Function getoutlookdAysmask(ByVal mask As Integer) As String
+    Public Function getoutlookDaysmask(ByVal mask As Integer) As String
         Dim daystr As String = ""
         If mask >= 64 Then
             mask = mask - 64

@@ -44,7 +44,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Signs in to Google and lists its calendars into ComboBox3, choosing the one saved in the
-    ''' settings (DolfG); etry follows the choice.
+    ''' settings (FoldG); etry follows the choice.
     ''' </summary>
     Public Sub LoadGmailInfo()
         Try
@@ -56,7 +56,7 @@ Partial Public Class Form1
             Dim calendarList As Google.Apis.Calendar.v3.Data.CalendarList = serv1.CalendarList.List.Fetch()
             ComboBox3.Items.Clear()
             ComboBox3.Items.AddRange(calendarList.Items.ToArray())
-            ComboBox3.SelectedIndex = Math.Max(ComboBox3.FindStringExact(DolfG), 0)
+            ComboBox3.SelectedIndex = Math.Max(ComboBox3.FindStringExact(FoldG), 0)
         Catch ex As Exception
             ToolStripStatusLabel1.Text = "Cannot load Google Calendars. See Log for details"
             WriteEventErrorLog("Error connecting to Google for Auth : " & ex.Message)

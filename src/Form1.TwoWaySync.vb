@@ -325,9 +325,9 @@ Partial Public Class Form1
                                         rstart = rstart & "UNTIL=" & newdate & ";"
                                     End If
                                     ' The weekday list comes from the Outlook DayOfWeekMask via
-                                    ' getoutlookdAysmask; BYDAY is last, so no separator follows
+                                    ' getoutlookDaysmask; BYDAY is last, so no separator follows
                                     ' it.
-                                    rstart = rstart & "BYDAY=" & getoutlookdAysmask(e.GetRecurrencePattern.DayOfWeekMask)
+                                    rstart = rstart & "BYDAY=" & getoutlookDaysmask(e.GetRecurrencePattern.DayOfWeekMask)
                                     If gen(ieg).Recurrence Is Nothing Then
                                         gen(ieg).Recurrence = New List(Of String)()
                                     End If
@@ -430,7 +430,7 @@ Partial Public Class Form1
                                         Else
                                             ' Any other mask prefixes the instance number to the
                                             ' day list, giving an RRULE ordinal weekday.
-                                            rstart = rstart & "BYDAY=" & If(e.GetRecurrencePattern.Instance = 5, "-1", e.GetRecurrencePattern.Instance.ToString) & getoutlookdAysmask(e.GetRecurrencePattern.DayOfWeekMask)
+                                            rstart = rstart & "BYDAY=" & If(e.GetRecurrencePattern.Instance = 5, "-1", e.GetRecurrencePattern.Instance.ToString) & getoutlookDaysmask(e.GetRecurrencePattern.DayOfWeekMask)
                                         End If
 
                                     End If
